@@ -18,7 +18,7 @@ Friend Class Shell32ZipOnly
    Friend Interface IShellDispatch
       ReadOnly Property Dummi1() As Object
       ReadOnly Property Dummi2() As Object
-      Function [NameSpace](ByVal vDir As Object) As ShellFolder
+      Function [NameSpace](ByVal vDir As Object) As Shell32.Folder
    End Interface
 
    <Global.System.Runtime.InteropServices.ComImportAttribute(), Global.System.Runtime.InteropServices.GuidAttribute("BBCBDE60-C3FF-11CE-8350-444553540000"), Global.System.Runtime.InteropServices.TypeLibTypeAttribute(CType(((Global.System.Runtime.InteropServices.TypeLibTypeFlags.FDual Or Global.System.Runtime.InteropServices.TypeLibTypeFlags.FDispatchable)), Global.System.Runtime.InteropServices.TypeLibTypeFlags)), Global.System.Runtime.InteropServices.InterfaceTypeAttribute(Global.System.Runtime.InteropServices.ComInterfaceType.InterfaceIsIDispatch)> _

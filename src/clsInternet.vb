@@ -34,19 +34,19 @@ Friend Class clsInternet
 			MyParent._Report.Append(vbNewLine & " - get internet status results in : ")
 			Help = InternetStatus
 			Select Case Help
-				Case NativeMethods.ConnectionStatus.INTERNET_CONNECTION_MODEM
+				Case frmReflectometer.InternetStatus.INTERNET_CONNECTION_MODEM
 					MyParent._Report.Append("by modem")
-				Case NativeMethods.ConnectionStatus.INTERNET_CONNECTION_LAN
+				Case frmReflectometer.InternetStatus.INTERNET_CONNECTION_LAN
 					MyParent._Report.Append("by lan")
-				Case NativeMethods.ConnectionStatus.INTERNET_CONNECTION_PROXY
+				Case frmReflectometer.InternetStatus.INTERNET_CONNECTION_PROXY
 					MyParent._Report.Append("throug proxy")
-				Case NativeMethods.ConnectionStatus.INTERNET_CONNECTION_MODEM_BUSY
+				Case frmReflectometer.InternetStatus.INTERNET_CONNECTION_MODEM_BUSY
 					MyParent._Report.Append("modem is busy")
-				Case NativeMethods.ConnectionStatus.INTERNET_CONNECTION_OFFLINE
+				Case frmReflectometer.InternetStatus.INTERNET_CONNECTION_OFFLINE
 					MyParent._Report.Append("connection is offline")
-				Case NativeMethods.ConnectionStatus.INTERNET_CONNECTION_CONFIGURED
+				Case frmReflectometer.InternetStatus.INTERNET_CONNECTION_CONFIGURED
 					MyParent._Report.Append("is configured")
-				Case NativeMethods.ConnectionStatus.INTERNET_RAS_INSTALLED
+				Case frmReflectometer.InternetStatus.INTERNET_RAS_INSTALLED
 					MyParent._Report.Append("through ras")
 				Case -99
 					MyParent._Report.Append("not network detected")
@@ -92,7 +92,7 @@ Friend Class clsInternet
 	End Sub
 
 	'Implement IDisposable.
-	Friend Overloads Sub Dispose() Implements IDisposable.Dispose, IMN_ALL.Dispose
+	Friend Overloads Sub Dispose() Implements IMN_ALL.Dispose
 		Try
 			Dispose(True)
 			GC.SuppressFinalize(Me)
@@ -384,6 +384,7 @@ Friend Class clsInternet
 
 	Private Sub StopUhrStarten(Image As Integer, Sekunden As Double)
 		StopUhr = New clsStopwatch(Image, Sekunden)
+		StopUhr.Set_My_Parent = MyParent
 		StopUhr.StartWatch()
 	End Sub
 
@@ -408,31 +409,31 @@ Friend Class clsInternet
 #Region "Functions"
 
 	Friend Function Is_Internet_Configured() As Boolean
-		Return ((InternetStatus And NativeMethods.ConnectionStatus.INTERNET_CONNECTION_CONFIGURED) <> 0)
+		Return ((InternetStatus And frmReflectometer.InternetStatus.INTERNET_CONNECTION_CONFIGURED) <> 0)
 	End Function
 
 	Friend Function Is_Internet_Connnected_Via_LAN() As Boolean
-		Return ((InternetStatus And NativeMethods.ConnectionStatus.INTERNET_CONNECTION_LAN) <> 0)
+		Return ((InternetStatus And frmReflectometer.InternetStatus.INTERNET_CONNECTION_LAN) <> 0)
 	End Function
 
 	Friend Function Is_Internet_Connnected_Via_Modem() As Boolean
-		Return ((InternetStatus And NativeMethods.ConnectionStatus.INTERNET_CONNECTION_MODEM) <> 0)
+		Return ((InternetStatus And frmReflectometer.InternetStatus.INTERNET_CONNECTION_MODEM) <> 0)
 	End Function
 
 	Friend Function Is_Internet_Connnected_Via_Proxy() As Boolean
-		Return ((InternetStatus And NativeMethods.ConnectionStatus.INTERNET_CONNECTION_PROXY) <> 0)
+		Return ((InternetStatus And frmReflectometer.InternetStatus.INTERNET_CONNECTION_PROXY) <> 0)
 	End Function
 
 	Friend Function Is_Internet_Offline() As Boolean
-		Return ((InternetStatus And NativeMethods.ConnectionStatus.INTERNET_CONNECTION_OFFLINE) <> 0)
+		Return ((InternetStatus And frmReflectometer.InternetStatus.INTERNET_CONNECTION_OFFLINE) <> 0)
 	End Function
 
 	Friend Function Is_Internet_Modem_Busy() As Boolean
-		Return ((InternetStatus And NativeMethods.ConnectionStatus.INTERNET_CONNECTION_MODEM_BUSY) <> 0)
+		Return ((InternetStatus And frmReflectometer.InternetStatus.INTERNET_CONNECTION_MODEM_BUSY) <> 0)
 	End Function
 
 	Friend Function Is_Internet_Connnected_Via_RAS() As Boolean
-		Return ((InternetStatus And NativeMethods.ConnectionStatus.INTERNET_RAS_INSTALLED) <> 0)
+		Return ((InternetStatus And frmReflectometer.InternetStatus.INTERNET_RAS_INSTALLED) <> 0)
 	End Function
 
 #End Region

@@ -23,6 +23,7 @@ Friend Class clsLogWriter
     Friend WriteOnly Property Set_My_Parent As frmReflectometer Implements IMN_Class.set_My_Parent
         Set(value As frmReflectometer)
             MyParent = value
+            InitializeEventLog()
         End Set
     End Property
 
@@ -56,7 +57,7 @@ Friend Class clsLogWriter
     End Sub
 
     'Implement IDisposable.
-    Friend Overloads Sub Dispose() Implements IMN_ALL.Dispose, System.IDisposable.Dispose
+    Friend Overloads Sub Dispose() Implements IMN_ALL.Dispose
         Try
             Dispose(True)
             GC.SuppressFinalize(Me)

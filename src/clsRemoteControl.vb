@@ -74,7 +74,7 @@ Imports System.Management
         End Set
     End Property
 
-    Friend ReadOnly Property Is_Disposed() As Boolean
+    Friend ReadOnly Property Is_Disposed() As Boolean Implements IMN_ALL.Is_Disposed
         Get
             Return disposed
         End Get

@@ -23,7 +23,7 @@ Imports System.GC
     ''' This must be set before any other member is used, because every path reports through
     ''' MyParent.
     ''' </summary>
-    Friend WriteOnly Property Set_My_Parent() As frmReflectometer
+    Friend WriteOnly Property Set_My_Parent() As frmReflectometer Implements IMN_Class.Set_My_Parent
         Set(ByVal value As frmReflectometer)
             MyParent = value
             MyParent._Report.Append(vbCrLf & " - clsUpdateRelax started" & vbCrLf)

@@ -13,7 +13,7 @@ Imports System.Threading
    ''' Must be set before any other member is used; every method reports through MyParent and writes
    ''' to its controls.
    ''' </summary>
-   Friend WriteOnly Property Set_My_Parent() As frmReflectometer
+   Friend WriteOnly Property Set_My_Parent() As frmReflectometer Implements IMN_Class.Set_My_Parent
       Set(ByVal value As frmReflectometer)
          MyParent = value
          MyParent._Report.Append(vbCrLf & " - clsUpdateRelax started" & vbCrLf)

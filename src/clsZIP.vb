@@ -9,7 +9,7 @@
    ''' <summary>
    ''' Must be set before UnZip; WriteError reports through MyParent.
    ''' </summary>
-   Friend WriteOnly Property Set_My_Parent() As frmReflectometer
+   Friend WriteOnly Property Set_My_Parent() As frmReflectometer Implements IMN_Class.Set_My_Parent
       Set(ByVal value As frmReflectometer)
          MyParent = value
       End Set
@@ -135,7 +135,7 @@
    ''' Created on first use and kept for later calls; FinalReleaseComObject below is never applied
    ''' to it.
    ''' </summary>
-   Private _shell As Shell32.IShellDispatch
+   Private _shell As Shell32ZipOnly.IShellDispatch
    ''' <summary>
    ''' Copies every item of the ZIP file to destination. The destination folder is not created here
    ''' and must already exist. Errors are logged and not passed on.
@@ -145,7 +145,7 @@
          ULog.Append(vbCrLf)
          ULog.Append(" - start Sub ShellCopy" & vbCrLf)
          ' Create the shell COM object.
-         If _shell Is Nothing Then _shell = CType(CreateObject("Shell.Application", ""), Shell32.IShellDispatch)
+         If _shell Is Nothing Then _shell = CType(CreateObject("Shell.Application", ""), Shell32ZipOnly.IShellDispatch)
 
          ' Open the destination folder.
          Dim objDestinationFolder As Shell32.Folder = _shell.[Namespace](destination)

@@ -23,6 +23,11 @@ Friend Class frmMNMessage
             Return ClassName
         End Get
     End Property
+    Friend ReadOnly Property Is_Disposed() As Boolean Implements IMN_ALL.Is_Disposed
+        Get
+            Return IsDisposed
+        End Get
+    End Property
 
     ''' <summary>
     ''' Dispose calls this before disposing components; afterwards errors report an empty class

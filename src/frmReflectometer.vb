@@ -94,13 +94,47 @@ Public Class frmReflectometer
             Return Me.Abbrechen
         End Get
     End Property
-    Friend ReadOnly Property Class_Name() As String
+    Friend ReadOnly Property Class_Name() As String Implements IMN_ALL.Class_Name
         Get
             Return ClassName
         End Get
     End Property
+    Friend ReadOnly Property Is_Disposed() As Boolean Implements IMN_ALL.Is_Disposed
+        Get
+            Return IsDisposed
+        End Get
+    End Property
 
-    Private Sub frmReflectometer_FormClosing(sender As Object, e As System.Windows.Forms.FormClosingEventArgs)
+    Public Sub New()
+        InitializeComponent()
+        Try
+            ClassName = "frmReflectometer"
+            CI = Threading.Thread.CurrentThread.CurrentCulture
+            _Report = New StringBuilder(100000)
+            Protocol = New StringBuilder(10000)
+            _Writer = New clsMessageWriter
+            _Writer.Set_My_Parent = Me
+            Log_Writer = New clsLogWriter
+            Log_Writer.Set_My_Parent = Me
+            MyInternet = New clsInternet
+            MyInternet.Set_My_Parent = Me
+            _InternVersions = New clsDatenSoftwareVersions
+            _ConnectedDevice = New clsDatenConnectedDevice
+            ReDim _DeviceInfos(13)
+            For i As Integer = 0 To _DeviceInfos.GetUpperBound(0)
+                _DeviceInfos(i) = New clsDatenDeviceInfo
+            Next
+            ReDim UpdateFileName(1)
+            ReDim Exclusions(12)
+            ExclusionsPath = Application.StartupPath & "\exclusions.txt"
+            SetNames()
+            GetDeviceType()
+        Catch ex As Exception
+            WriteError("Sub New", ex)
+        End Try
+    End Sub
+
+    Private Sub frmReflectometer_FormClosing(sender As Object, e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         Try
             _Report.Append(" - close application" & vbCrLf)
             If _Report.Length > 10 Then
@@ -246,8 +280,22 @@ Public Class frmReflectometer
             DisplayError(tmpErrMsg)
         End Try
     End Sub
+    Private Sub DisplayError(ByVal Message As String)
+        ShowMessage(Message, MessageBoxIcon.Error)
+    End Sub
+    Friend Sub My_Error(ByVal Message As String)
+        DisplayError(Message)
+    End Sub
+    Friend Sub My_Stop(ByVal Message As String)
+        ShowMessage(Message, MessageBoxIcon.Stop)
+    End Sub
+    Private Sub ShowMessage(ByVal Message As String, ByVal Icon As MessageBoxIcon)
+        Using Box As New clsTopMostMessageBox
+            Box.Show(Message, Text, MessageBoxButtons.OK, Icon)
+        End Using
+    End Sub
 
-    Private Sub frmRelax_Load(sender As Object, e As System.EventArgs)
+    Private Sub frmRelax_Load(sender As Object, e As System.EventArgs) Handles Me.Load
         Try
             SetDownLoadPathes()
             lblCOM.Text = String.Empty
@@ -372,6 +420,7 @@ Public Class frmReflectometer
             Dim tmpFiles As FileInfo() = tmpDir.GetFiles("*.bin")
             If tmpFiles.Length > 1 Then
                 If Not _ConnectedDevice.IsNeutralVersion Then
+                    _ConnectedDevice.NotUnique = True
                     _Report.Append(" - ERROR : bin file not unique, " &
                                    "count = " & tmpFiles.Length & vbCrLf)
                     Return Nothing
@@ -1102,7 +1151,7 @@ Public Class frmReflectometer
         Try
             Dim tmplen As String = _Writer.ReadTextFile(Pfad)
             _Report.Append(" - file size of is " & Pfad & " " & tmplen.Length & " bytes" & vbCrLf)
-            Exclusions = tmplen.Split(New [Char]() {Chr(13)})   ' durch CR "trennen"
+            Exclusions = tmplen.Split(New [Char]() {Chr(13), Chr(10)}, StringSplitOptions.RemoveEmptyEntries)   ' durch CR und LF "trennen"
             _Report.Append(" - found " & Exclusions.Length & " exclusions entries" & vbCrLf)
             For ii As Integer = 0 To Exclusions.GetUpperBound(0)
                 Exclusions(ii) = Exclusions(ii).Replace(Chr(10), String.Empty)  ' LF entfernen
@@ -1215,7 +1264,7 @@ Public Class frmReflectometer
                 tmpVersAll(i) = tmpVersAll(i).Replace(Chr(10), String.Empty)
             Next
             Dim Versions1 As String() = tmpVersAll(_ConnectedDevice.ConnectedDevice).Split(";"c)
-            Dim Versions2 As String() = tmpVersAll(_ConnectedDevice.ConnectedDevice).Split(";"c)
+            Dim Versions2 As String() = tmpVersAll(_ConnectedDevice.ConnectedDevice + 1).Split(";"c)
             Dim tmpOut As String() = New String(1) {}
             tmpOut(0) = Versions1(0)
             tmpOut(1) = Versions2(0)

@@ -21,6 +21,11 @@ Friend Class frmWarten
             Return ClassName
         End Get
     End Property
+    Friend ReadOnly Property Is_Disposed() As Boolean Implements IMN_ALL.Is_Disposed
+        Get
+            Return IsDisposed
+        End Get
+    End Property
 
     ''' <summary>
     ''' Dispose runs this only when disposing is true.

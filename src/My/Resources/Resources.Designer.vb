@@ -53,7 +53,7 @@ Namespace My.Resources
         '''<summary>
         '''  Looks up a localized resource of type System.Drawing.Bitmap.
         '''</summary>
-        Friend ReadOnly Property cpm() As System.Drawing.Bitmap
+        Friend ReadOnly Property ralnedor() As System.Drawing.Bitmap
             Get
                 Dim obj As Object = ResourceManager.GetObject("cpm", resourceCulture)
                 Return CType(obj, System.Drawing.Bitmap)
