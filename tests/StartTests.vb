@@ -1,0 +1,70 @@
+Imports System.IO
+
+Public Class StartTests
+    Inherits ProgramTest
+
+    <Fact>
+    Public Sub StartsBrandedForTheDeviceOfTheBinFile()
+        Run(Sub()
+                UseBinFiles("PHX")
+                File.Delete(Exclusions)
+                Dim Form As frmReflectometer = StartForm()
+                Assert.Equal("Contoso Devices Co. QUANTOFIX® Relax : Update Software", Form.Text)
+                Assert.Equal(352, Form.Height)
+                Assert.Equal(New Size(127, 80), Form.PictureBox1.Size)
+                Assert.Contains("Bluetooth" & vbCrLf, File.ReadAllText(Exclusions))
+                Form.Close()
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub MissingOrUnclearBinFileStopsTheProgram()
+        Run(Sub()
+                For Each Case_ As String() In {New String() {}, New String() {"MN", "QFX"}}
+                    UseBinFiles(Case_)
+                    Dim Shown As String = Nothing
+                    WhenWindowOpens(Sub(Box)
+                                        Shown = MessageText(Box)
+                                        Box.Close()
+                                    End Sub)
+                    Dim Form As frmReflectometer = StartForm()
+                    Assert.Equal(If(Case_.Length = 0, "Important system file missing, application is shutting down ...",
+                                    "Device definition not clear, see 'updatelog\relax_update.log'"), Shown)
+                    Assert.True(Form.IsDisposed)
+                Next
+                Assert.Contains(" - ERROR : bin file not unique, count = 2", File.ReadAllText(Path.Combine(Folder, "updatelog", "relax_update.log")))
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ClosingAppendsTheReportToTheUpdateLog()
+        Run(Sub()
+                UseBinFiles("MN")
+                Dim Log As String = Path.Combine(Folder, "updatelog", "relax_update.log")
+                File.Delete(Log)
+                StartForm().Close()
+                Dim Added As String = File.ReadAllText(Log)
+                Assert.Matches("^ --- \d{4}-\d\d-\d\d, \d\d:\d\d:\d\d\r\n", Added)
+                Assert.Contains(" - start checking rights", Added)
+                Assert.EndsWith(" - close application" & vbCrLf & vbCrLf & vbCrLf, Added)
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub FailedWriteRightsCheckLandsInTheErrorLog()
+        Run(Sub()
+                UseBinFiles("MN")
+                Dim Blocker As String = Path.Combine(Folder, "test")
+                File.WriteAllText(Blocker, "")
+                Dim Log As String = Path.Combine(Folder, "errorlog", "error.log")
+                File.Delete(Log)
+                Try
+                    StartForm().Close()
+                Finally
+                    File.Delete(Blocker)
+                End Try
+                Assert.Matches("^ --- \d{4}-\d\d-\d\d, \d\d:\d\d:\d\d\r\nClass frmReflectometer, Sub CheckWriteRight, test failed", File.ReadAllText(Log))
+            End Sub)
+    End Sub
+
+End Class
