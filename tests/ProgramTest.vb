@@ -87,6 +87,16 @@ Public MustInherit Class ProgramTest
     End Function
 
     ''' <summary>
+    ''' Starts the program and searches with the binoculars button; the device must be found.
+    ''' </summary>
+    Protected Shared Function FindDevice() As frmReflectometer
+        Dim Form As frmReflectometer = StartForm()
+        Form.cmdSuchen.PerformClick()
+        Assert.True(Form._COM.Is_Connected)
+        Return Form
+    End Function
+
+    ''' <summary>
     ''' The text of Mono's message box.
     ''' </summary>
     Protected Shared Function MessageText(ByVal Box As Form) As String
@@ -94,11 +104,24 @@ Public MustInherit Class ProgramTest
     End Function
 
     ''' <summary>
-    ''' Picks FileName in the next file dialog as a user does: types it and presses Enter.
+    ''' Picks FileName in the next file dialog as a user does: enters it as the file name, then Open.
     ''' </summary>
     Protected Shared Sub ChooseInFileDialog(ByVal FileName As String)
-        WhenWindowOpens(Sub(Dialog) SendKeys.Send(FileName & "{ENTER}"))
+        WhenWindowOpens(Sub(Dialog)
+                            Dim Controls As List(Of Control) = AllControls(Dialog)
+                            Controls.OfType(Of ComboBox).First(Function(Box) Box.DropDownStyle = ComboBoxStyle.DropDown).Text = FileName
+                            Controls.OfType(Of Button).First(Function(Button) Button.Text.Replace("&", "") = "Open").PerformClick()
+                        End Sub)
     End Sub
+
+    Private Shared Function AllControls(ByVal Parent As Control) As List(Of Control)
+        Dim Found As New List(Of Control)
+        For Each Child As Control In Parent.Controls
+            Found.Add(Child)
+            Found.AddRange(AllControls(Child))
+        Next
+        Return Found
+    End Function
 
     ''' <summary>
     ''' Answers the next modal window (a message box or a dialog) by Answer.

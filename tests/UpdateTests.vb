@@ -1,0 +1,88 @@
+Imports System.IO
+
+Public Class UpdateTests
+    Inherits ProgramTest
+
+    ''' <summary>
+    ''' An update image: code at the bottom and at the top sector, the rest erased (&amp;HFF).
+    ''' </summary>
+    Private Shared Function MakeUpdateFile(ByVal Name As String, ByVal Length As Integer) As String
+        Dim Image(Length - 1) As Byte
+        For i As Integer = 0 To Length - 1
+            Image(i) = If(i < &H2000 OrElse (i >= Length - &H4000 AndAlso i < Length - &H3F00), CByte((i * 7 + 3) And &HFF), CByte(&HFF))
+        Next
+        Dim FileName As String = Path.Combine(Path.GetTempPath, Name)
+        File.WriteAllBytes(FileName, Image)
+        Return FileName
+    End Function
+
+    <Fact>
+    Public Sub OldDeviceIsUpdatedFromAChosenPrgFile()
+        Run(Sub()
+                UseBinFiles("MN")
+                Dim Update As String = MakeUpdateFile("relax_test.prg", &H20000)
+                Using PlugIn("MN", "2.20", 1)
+                    Dim Form As frmReflectometer = FindDevice()
+                    ChooseInFileDialog(Update)
+                    Form.cmdOpenUpdate.PerformClick()
+                    Assert.Equal("Reflectometer update from file!", Form.lblInfo.Text)
+                    Assert.Equal(Update, Form.lblFile.Text)
+                    Form.cmdWriteUpdate.PerformClick()
+                    Assert.Equal("Update complete!", Form.lblInfo.Text)
+                    Assert.Equal(File.ReadAllBytes(Update), File.ReadAllBytes(FlashFile))
+                    Form.Close()
+                End Using
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub NewDeviceIsUpdatedFromTheCompiledFirmware()
+        Run(Sub()
+                UseBinFiles("QFX")
+                Using PlugIn("QFX", "2.23", 2)
+                    Dim Form As frmReflectometer = FindDevice()
+                    Assert.Equal("Source : Local file or compiled resource", Form.lblFile.Text)
+                    Form.cmdWriteUpdate.PerformClick()
+                    Assert.Equal("Update complete!", Form.lblInfo.Text)
+                    Assert.Equal("qrelax_mn2.prg", Form.lblFile.Text)
+                    Dim Written As Byte() = File.ReadAllBytes(Path.Combine(Path.GetTempPath, "relax_update", "qrelax_mn2.prg"))
+                    Assert.Equal(262144, Written.Length)
+                    Assert.Equal(Written, File.ReadAllBytes(FlashFile))
+                    Form.Close()
+                End Using
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub UpdateFileOfTheWrongLengthIsRefused()
+        Run(Sub()
+                UseBinFiles("QFX")
+                Dim Update As String = MakeUpdateFile("qrelax_short2.prg", &H20000)
+                Using PlugIn("QFX", "2.23", 2)
+                    Dim Form As frmReflectometer = FindDevice()
+                    ChooseInFileDialog(Update)
+                    Form.cmdOpenUpdate.PerformClick()
+                    Assert.Equal(Update, Form.lblFile.Text)
+                    Form.cmdWriteUpdate.PerformClick()
+                    Assert.Equal("Error in CheckUpdateBytes, file length incorrect!", Form.lblInfo.Text)
+                    Assert.False(File.Exists(FlashFile))
+                    Form.Close()
+                End Using
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub DeviceOfAnotherTypeIsNotUpdated()
+        Run(Sub()
+                UseBinFiles("QFX")
+                Using PlugIn("MN", "2.23", 2)
+                    Dim Form As frmReflectometer = FindDevice()
+                    Form.cmdWriteUpdate.PerformClick()
+                    Assert.Equal("Device is not suited for the selected update file!", Form.lblInfo.Text)
+                    Assert.False(File.Exists(FlashFile))
+                    Form.Close()
+                End Using
+            End Sub)
+    End Sub
+
+End Class
