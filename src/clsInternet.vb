@@ -25,6 +25,7 @@ Friend Class clsInternet
 	Friend WriteOnly Property Set_My_Parent As frmReflectometer Implements IMN_Class.set_My_Parent
 		Set(value As frmReflectometer)
 			MyParent = value
+			MNMessage.Set_My_Parent = value
 		End Set
 	End Property
 

@@ -20,6 +20,7 @@ Public Class InternetTests
                 Using Server = ServeDownloads(), Device = PlugIn("QFX", "2.23", 2)
                     Dim Form As frmReflectometer = FindDevice()
                     Assert.Equal("Source : Internet", Form.lblFile.Text)
+                    Assert.Contains(" - version of internet updtate file is : 1.48", Form._Report.ToString)
                     Dim Downloaded As String = Path.Combine(Path.GetTempPath, "relax_update", "qrelax_mn2.prg")
                     Assert.True(File.Exists(Downloaded))
                     Form.cmdWriteUpdate.PerformClick()
