@@ -2,7 +2,7 @@
 # Builds and starts ElviRen under Mono (under Xvfb where there is no display), with the stand-ins
 # for the hosts these machines lack (see README):
 #   bash start.sh [--bin CODE] [--device CODE VERSION GENERATION] [--server]
-#   --bin CODE      the device definition beside the program: CODE.bin (default: mn)
+#   --bin CODE      the device definition beside the program: CODE.bin (default: mn; '' for none)
 #   --device ...    the reflectometer's stand-in on /dev/ttyUSB0 (needs root), e.g. QFX 2.23 2;
 #                   generation 1 is an old device, 2 a new one. It writes its flash, once the
 #                   update starts the firmware, to the temp folder's reflectometer_flash.img
@@ -25,7 +25,7 @@ for project in src/ElviRen.vbproj stubs/Reflectometer/Reflectometer.vbproj stubs
 done
 program="$PWD/src/bin/Debug/net48"
 rm -f "$program"/*.bin
-: > "$program/$bin.bin"
+[ -z "$bin" ] || : > "$program/$bin.bin"
 stand_ins=()
 trap 'kill "${stand_ins[@]}" 2>/dev/null || true' EXIT
 if [ ${#device[@]} -gt 0 ]; then
