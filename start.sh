@@ -27,7 +27,7 @@ program="$PWD/src/bin/Debug/net48"
 rm -f "$program"/*.bin
 [ -z "$bin" ] || : > "$program/$bin.bin"
 stand_ins=()
-trap 'kill "${stand_ins[@]}" 2>/dev/null || true' EXIT
+trap 'kill "${stand_ins[@]}" 2>/dev/null; [ ${#device[@]} -eq 0 ] || rm -f /dev/ttyUSB0' EXIT
 if [ ${#device[@]} -gt 0 ]; then
     mono stubs/Reflectometer/bin/Debug/net48/Reflectometer.exe "${device[@]}" /dev/ttyUSB0 "${TMPDIR:-/tmp}/reflectometer_flash.img" &
     stand_ins+=($!)

@@ -88,7 +88,7 @@ Public Class Device
         tcgetattr(Slave, Settings)
         cfmakeraw(Settings)
         tcsetattr(Slave, 0, Settings)
-        If File.Exists(PortLink) Then File.Delete(PortLink)
+        File.Delete(PortLink)
         If symlink(SlaveName, PortLink) <> 0 Then Throw New IOException("can't link " & PortLink)
         Reader = New Thread(AddressOf Serve) With {.IsBackground = True}
         Reader.Start()
@@ -97,7 +97,7 @@ Public Class Device
     Public Sub Dispose() Implements IDisposable.Dispose
         Stopping = True
         If Reader IsNot Nothing Then Reader.Join()
-        If File.Exists(PortLink) Then File.Delete(PortLink)
+        File.Delete(PortLink)
         If Slave >= 0 Then close(Slave)
         If Master >= 0 Then close(Master)
         Slave = -1
