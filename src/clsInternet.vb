@@ -341,7 +341,7 @@ Friend Class clsInternet
 			wResponse = wRequest.GetResponse
 			MyParent.ProgressBar1.Value = 0
 			MyParent.ProgressBar1.Visible = True
-			MyParent.ProgressBar1.Maximum = CInt(wResponse.ContentLength)
+			If wResponse.ContentLength > 0 Then MyParent.ProgressBar1.Maximum = CInt(wResponse.ContentLength)
 			Using fs As New IO.FileStream(FilePath(Counter), IO.FileMode.Create)
 				Dim br As New IO.BinaryReader(wResponse.GetResponseStream)
 				Dim bw As New IO.BinaryWriter(fs)
@@ -349,12 +349,12 @@ Friend Class clsInternet
 					' read the file in chunks of 1KB 1024
 					ByteCounter = br.Read(buffer, 0, 1024)
 					bw.Write(buffer, 0, ByteCounter)
-					MyParent.ProgressBar1.Value += ByteCounter
+					MyParent.ProgressBar1.Value = Math.Min(MyParent.ProgressBar1.Value + ByteCounter, MyParent.ProgressBar1.Maximum)
 				Loop While ByteCounter <> 0
 			End Using
 			Using ZP As New clsZIP
 				ZP.Set_My_Parent = MyParent
-				ZP.UnZip(FilePath(Counter))
+				If Not ZP.UnZip(FilePath(Counter)) Then Throw New IO.IOException("unzip of " & FilePath(Counter) & " failed")
 			End Using
 			wResponse.Close()
 			wRequest.Abort()
@@ -365,6 +365,8 @@ Friend Class clsInternet
 			Return True
 		Catch ex As Exception
 			WriteError("Sub GetHTTPZip, PresentPath = " & PresentPath, ex)
+			If wResponse IsNot Nothing Then wResponse.Close()
+			ReDim FilePath(1)
 			StopUhrBeenden()
 			MyParent._Report.Append(" - download of " & WebPath(Counter) & " not possible" & vbNewLine)
 			MyParent.lblInfo.Text = WebPath(Counter) & " not found!"

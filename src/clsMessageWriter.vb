@@ -19,6 +19,10 @@ Imports System.Windows.Forms
     Private StrWR As StreamWriter = Nothing
     Private StrRD As StreamReader = Nothing
     <NonSerialized()> Private FiStr As FileStream = Nothing
+    ''' <summary>
+    ''' Errors of Sub New, which runs before the parent is known; Set_My_Parent hands them on.
+    ''' </summary>
+    Private NewReport As New System.Text.StringBuilder
 
     Private ClassName As String = "clsMessageWriter"
 
@@ -31,6 +35,7 @@ Imports System.Windows.Forms
     WriteOnly Property Set_My_Parent As frmReflectometer Implements IMN_Class.Set_My_Parent
         Set(ByVal value As frmReflectometer)
             MyParent = value
+            MyParent._Report.Append(NewReport.ToString)
         End Set
     End Property
 
@@ -154,32 +159,32 @@ Imports System.Windows.Forms
                     Directory.CreateDirectory(ErrorLogPath)
                 End If
             Catch ex As Exception
-                MyParent._Report.Append(" - error in clsMessageWriter, Sub New : " & vbCrLf)
-                MyParent._Report.Append(ex.ToString & vbCrLf)
+                NewReport.Append(" - error in clsMessageWriter, Sub New : " & vbCrLf)
+                NewReport.Append(ex.ToString & vbCrLf)
             End Try
             Try
                 If Not Directory.Exists(ErrorLogPath) Then
                     Directory.CreateDirectory(ErrorLogPath)
                 End If
             Catch ex As Exception
-                MyParent._Report.Append(" - error in clsMessageWriter, Sub New : " & vbCrLf)
-                MyParent._Report.Append(ex.ToString & vbCrLf)
+                NewReport.Append(" - error in clsMessageWriter, Sub New : " & vbCrLf)
+                NewReport.Append(ex.ToString & vbCrLf)
             End Try
             Try
                 If Not Directory.Exists(MessageLogPath) Then
                     Directory.CreateDirectory(MessageLogPath)
                 End If
             Catch ex As Exception
-                MyParent._Report.Append(" - error in clsMessageWriter, Sub New : " & vbCrLf)
-                MyParent._Report.Append(ex.ToString & vbCrLf)
+                NewReport.Append(" - error in clsMessageWriter, Sub New : " & vbCrLf)
+                NewReport.Append(ex.ToString & vbCrLf)
             End Try
             ' The file names are added only after the folder checks, so those checks test
             ' folders rather than log files.
             ErrorLogPath &= "\error.log"
             MessageLogPath &= "\relax_update.log"
         Catch ex As Exception
-            MyParent._Report.Append(" - error in clsMessageWriter, Sub New : " & vbCrLf)
-            MyParent._Report.Append(ex.ToString & vbCrLf)
+            NewReport.Append(" - error in clsMessageWriter, Sub New : " & vbCrLf)
+            NewReport.Append(ex.ToString & vbCrLf)
         End Try
     End Sub
 
@@ -227,7 +232,7 @@ Imports System.Windows.Forms
     ''' </summary>
     Friend Function ReadTextFile(ByVal Path As String) As String
         Try
-            Me.FiStr = New System.IO.FileStream(Path, System.IO.FileMode.Open)
+            Me.FiStr = New System.IO.FileStream(Path, System.IO.FileMode.Open, System.IO.FileAccess.Read, System.IO.FileShare.ReadWrite)
             Me.StrRD = New System.IO.StreamReader(Me.FiStr, System.Text.Encoding.Default)
             Dim res As String = Me.StrRD.ReadToEnd()
             Me.StrRD.Close() : Me.FiStr.Close()
@@ -247,7 +252,7 @@ Imports System.Windows.Forms
                 Dim result0(1) As Byte : result0(0) = 0 : result0(1) = 0
                 Return result0
             End If
-            Using FStrIn As System.IO.FileStream = New System.IO.FileStream(Path, System.IO.FileMode.Open)
+            Using FStrIn As System.IO.FileStream = New System.IO.FileStream(Path, System.IO.FileMode.Open, System.IO.FileAccess.Read, System.IO.FileShare.ReadWrite)
                 ' The encoding affects only character reads; ReadBytes ignores it.
                 Dim BinStrIn As System.IO.BinaryReader = New System.IO.BinaryReader(FStrIn, System.Text.Encoding.BigEndianUnicode)
                 ' CInt overflows for files of 2 GB or more, so those end in the catch and

@@ -386,7 +386,7 @@ Imports System.Management
 
             If MyParent.IsDisposed Or disposed Then Return False
 
-            cPorts2 = GetFriendlyNames()
+            cPorts2 = If(GetFriendlyNames(), New String() {})
 
             If cPorts2.Length > 0 Then
                 For i As Integer = 0 To cPorts2.GetUpperBound(0)
@@ -437,6 +437,7 @@ Imports System.Management
                             IsConnected = True
                             MyParent.ProgressBar2.Visible = False
                             MyParent._ConnectedDevice.DeviceVersion = 1
+                            Beschäftigt = False
                             Return True
                         End If
                     Catch ex As Exception
@@ -463,10 +464,10 @@ Imports System.Management
             Else
                 MyParent.ProgressBar2.Minimum = 0
                 MyParent.ProgressBar2.Value = 0
-                If cPorts2.Length = 0 Then
+                If cPorts3.Length = 0 Then
                     MyParent.ProgressBar2.Maximum = 0
                 Else
-                    MyParent.ProgressBar2.Maximum = cPorts2.GetUpperBound(0)
+                    MyParent.ProgressBar2.Maximum = cPorts3.GetUpperBound(0)
                 End If
 
                 Dim j As Integer = 0
@@ -496,6 +497,7 @@ Imports System.Management
                                     IsConnected = True
                                     MyParent.ProgressBar2.Visible = False
                                     MyParent._ConnectedDevice.DeviceVersion = 1
+                                    Beschäftigt = False
                                     Return True
                                 End If
                             End If
@@ -540,7 +542,7 @@ Imports System.Management
 
             If MyParent.IsDisposed Or disposed Then Return False
 
-            cPorts2 = GetFriendlyNames()
+            cPorts2 = If(GetFriendlyNames(), New String() {})
 
             If cPorts2.Length > 0 Then
                 For i As Integer = 0 To cPorts2.GetUpperBound(0)
@@ -587,6 +589,7 @@ Imports System.Management
                             IsConnected = True
                             MyParent.ProgressBar2.Visible = False
                             MyParent._ConnectedDevice.DeviceVersion = 2
+                            Beschäftigt = False
                             Return True
                         End If
                     Catch ex As Exception
@@ -639,6 +642,7 @@ Imports System.Management
                                     IsConnected = True
                                     MyParent.ProgressBar2.Visible = False
                                     MyParent._ConnectedDevice.DeviceVersion = 2
+                                    Beschäftigt = False
                                     Return True
                                 End If
                             End If
@@ -862,6 +866,7 @@ Imports System.Management
                     End If
                 Next
             Next
+            oReturn.Dispose()
 
             ' With no match Count - 1 is -1, which gives an empty array, so callers can test
             ' Length = 0. Nothing comes back only after an exception.

@@ -124,6 +124,7 @@ Imports System.GC
                         If GoRelax() Then
                             MyParent.lblInfo.Text = "Update complete!"
                             MyParent._Report.Append(" - Update complete" & vbCrLf)
+                            Return (True)
                         Else
                             MyParent.lblInfo.Text = "Error in GoRelax!"
                             MyParent._Report.Append(" - Error in GoRelax" & vbCrLf)
@@ -140,7 +141,6 @@ Imports System.GC
                 MyParent.lblInfo.Text = "Error in CheckUpdateBytes, file length incorrect!"
                 MyParent._Report.Append(" - Error in CheckUpdateBytes, file length incorrect" & vbCrLf)
             End If
-            Return (True)
         Catch ex As Exception
             WriteError("Function ShowBox, UpdateFileBytes.Length = " & UpdateFileBytes.Length.ToString(CI), ex)
             MyParent._Report.Append(" - error in clsUpdateRelax, Function WriteToRelax : " & vbCrLf)

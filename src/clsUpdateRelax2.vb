@@ -120,8 +120,8 @@ Imports System.Threading
 
    ''' <summary>
    ''' Each step runs only if the one before it succeeded: length check, erase, write, start.
-   ''' Returns True whenever no exception escapes, also when a step fails; which step failed shows
-   ''' only in lblInfo and the report.
+   ''' Returns True only when every step succeeded; which step failed shows in lblInfo and the
+   ''' report.
    ''' </summary>
    Friend Function WriteToRelax(ByRef UpdateFileBytes As Byte()) As Boolean
       MyParent._Report.Append(" -start WriteToRelax" & vbCrLf)
@@ -135,6 +135,7 @@ Imports System.Threading
                   If GoRelax() Then
                      MyParent.lblInfo.Text = "Update complete!"
                      MyParent._Report.Append(" - Update complete" & vbCrLf)
+                     Return True
                   Else
                      MyParent.lblInfo.Text = "Error in GoRelax!"
                      MyParent._Report.Append(" - Error in GoRelax" & vbCrLf)
@@ -151,7 +152,6 @@ Imports System.Threading
             MyParent.lblInfo.Text = "Error in CheckUpdateBytes, file length incorrect!"
             MyParent._Report.Append(" - Error in CheckUpdateBytes, file length incorrect" & vbCrLf)
          End If
-         Return True
       Catch ex As Exception
          WriteError(String.Concat("Function ShowBox, UpdateFileBytes.Length = ", UpdateFileBytes.Length.ToString(CI)), ex)
          MyParent._Report.Append(" - error in clsUpdateRelax2, Function WriteToRelax : " & vbCrLf)

@@ -103,8 +103,7 @@
       End Get
    End Property
    ''' <summary>
-   ''' ShellCopy catches and logs its own errors, so True here only means no exception reached this
-   ''' method; whether the copy worked shows only in the log.
+   ''' ShellCopy catches and logs its own errors; True here means that it copied the items.
    ''' </summary>
    Friend Function UnZip(ByVal zipFilePath As String) As Boolean
       Try
@@ -115,7 +114,7 @@
          ' relax_update\.
          Dim decompressPath As String = String.Concat(System.IO.Path.GetTempPath(), "relax_update\")
          ULog.Append(" - set DecompressPath to " & decompressPath & vbCrLf)
-         ShellCopy(zipFilePath, decompressPath)
+         If Not ShellCopy(zipFilePath, decompressPath) Then Return False
          System.Windows.Forms.Application.DoEvents()
          ULog.Append(" - decompression suuccessfull" & vbCrLf)
          ULog.Append(" - end Sub UnZip" & vbCrLf)
@@ -138,9 +137,11 @@
    Private _shell As Shell32ZipOnly.IShellDispatch
    ''' <summary>
    ''' Copies every item of the ZIP file to destination. The destination folder is not created here
-   ''' and must already exist. Errors are logged and not passed on.
+   ''' and must already exist. Errors are logged and not passed on; the result tells whether the items
+   ''' were copied.
    ''' </summary>
-   Private Sub ShellCopy(ByVal source As String, ByVal destination As String)
+   Private Function ShellCopy(ByVal source As String, ByVal destination As String) As Boolean
+      Dim Copied As Boolean = False
       Try
          ULog.Append(vbCrLf)
          ULog.Append(" - start Sub ShellCopy" & vbCrLf)
@@ -157,6 +158,7 @@
          ULog.Append(" - try to copy " & source & " to " & destination & vbCrLf)
          ' Copy all files in the ZIP folder to the destination.
          objDestinationFolder.CopyHere(objZipItems, Nothing)
+         Copied = True
          ULog.Append(" - copy successfull" & vbCrLf)
          ' Releases the three shell objects at once instead of waiting for the garbage collector.
          System.Runtime.InteropServices.Marshal.FinalReleaseComObject(objZipItems)
@@ -173,5 +175,6 @@
       End Try
       ' Logged on both paths, as the catch does not rethrow.
       ULog.Append(" - end Sub ShellCopy" & vbCrLf)
-   End Sub
+      Return Copied
+   End Function
 End Class

@@ -393,7 +393,6 @@ Public Class frmReflectometer
                     If MyInternet.Is_Internet_Connnected_Via_LAN() Then lblFile.Text &= " (LAN)"
                     cmdWriteUpdate.Enabled = True
                     cmdWriteUpdate.Visible = True
-                    lblFile.Text = "Source : Internet"
                 End If
             Else
                 _Report.Append(" - no internet connection present" & vbCrLf)
@@ -907,7 +906,7 @@ Public Class frmReflectometer
                     UpdateFileName(1) = O.FileName
                     _ConnectedDevice.IsNewDevice = True
                     _Report.Append(" - selected update file name is " & UpdateFileName(1) & vbCrLf)
-                Else
+                ElseIf R = Windows.Forms.DialogResult.OK Then
                     UpdateFileName(0) = O.FileName
                     _ConnectedDevice.IsNewDevice = False
                     _Report.Append(" - selected update file name is " & UpdateFileName(0) & vbCrLf)
@@ -942,14 +941,16 @@ Public Class frmReflectometer
             _Report.Append(" - read file " & UpdateFileName(tmp2) & vbCrLf)
             _COM.SetRelaxToUpdateMode(_ConnectedDevice.DeviceVersion)
             If _ConnectedDevice.IsNewDevice Then
+                If Updater2 IsNot Nothing Then Updater2.Dispose()
                 Updater2 = New clsUpdateRelax2
                 Updater2.Set_My_Parent = Me
-                Updater2.WriteToRelax(Datei)
+                If Not Updater2.WriteToRelax(Datei) Then Exit Sub
             Else
 
+                If Updater1 IsNot Nothing Then Updater1.Dispose()
                 Updater1 = New clsUpdateRelax()
                 Updater1.Set_My_Parent = Me
-                Updater1.WriteToRelax(Datei)
+                If Not Updater1.WriteToRelax(Datei) Then Exit Sub
             End If
             _Report.Append(" - read file was successful" & vbCrLf)
             _Report.Append(vbCrLf)
@@ -1002,7 +1003,7 @@ Public Class frmReflectometer
                     Else
                         UpdateFileName(i) = String.Empty
                         _Report.Append(" - GetFileFromResource failed" & vbCrLf)
-                        Return Nothing
+                        If (i = 1) = _ConnectedDevice.IsNewDevice Then Return Nothing
                     End If
                 End Using
             Next

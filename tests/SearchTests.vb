@@ -65,4 +65,19 @@ Public Class SearchTests
             End Sub)
     End Sub
 
+    <Fact>
+    Public Sub WithoutFriendlyNamesTheOsPortNamesAreSearched()
+        Run(Sub()
+                UseBinFiles("MN")
+                Using PlugIn("MN", "2.20", 1)
+                    Dim Form As frmReflectometer = StartForm()
+                    Form._COM.Set_Exclusions = Nothing
+                    Form.cmdSuchen.PerformClick()
+                    Assert.Equal("Reflectometer found on /dev/ttyUSB0, Software Version = 2.20 !", Form.lblInfo.Text)
+                    Assert.Contains(" - connected to /dev/ttyUSB0 from SerialPort.GetPortNames", Form._Report.ToString)
+                    Form.Close()
+                End Using
+            End Sub)
+    End Sub
+
 End Class

@@ -67,4 +67,31 @@ Public Class StartTests
             End Sub)
     End Sub
 
+    <Fact>
+    Public Sub LogFolderThatCannotBeCreatedIsReportedAndTheProgramStarts()
+        Run(Sub()
+                UseBinFiles("MN")
+                Dim Blocker As String = Path.Combine(Folder, "errorlog")
+                If Directory.Exists(Blocker) Then Directory.Delete(Blocker, True)
+                File.WriteAllText(Blocker, "")
+                Dim Shown As String = Nothing
+                Dim Answer As Action(Of Form) = Nothing
+                Answer = Sub(Box)
+                             Shown = MessageText(Box)
+                             Box.Close()
+                             WhenWindowOpens(Answer)
+                         End Sub
+                WhenWindowOpens(Answer)
+                Try
+                    Dim Form As frmReflectometer = StartForm()
+                    Assert.Equal("SYVOLOR_ZENTEDOR RALMELIO® Relax : Update Software", Form.Text)
+                    Form.Close()
+                Finally
+                    File.Delete(Blocker)
+                End Try
+                Assert.Null(Shown)
+                Assert.Contains(" - error in clsMessageWriter, Sub New", File.ReadAllText(Path.Combine(Folder, "updatelog", "relax_update.log")))
+            End Sub)
+    End Sub
+
 End Class

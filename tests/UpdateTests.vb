@@ -65,6 +65,7 @@ Public Class UpdateTests
                     Assert.Equal(Update, Form.lblFile.Text)
                     Form.cmdWriteUpdate.PerformClick()
                     Assert.Equal("Error in CheckUpdateBytes, file length incorrect!", Form.lblInfo.Text)
+                    Assert.DoesNotContain(" - read file was successful", Form._Report.ToString)
                     Assert.False(File.Exists(FlashFile))
                     Form.Close()
                 End Using
@@ -82,6 +83,58 @@ Public Class UpdateTests
                     Assert.False(File.Exists(FlashFile))
                     Form.Close()
                 End Using
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub OldDeviceWithoutSecondFirmwareIsUpdatedFromTheCompiledFirmware()
+        Run(Sub()
+                UseBinFiles("MSC")
+                Using PlugIn("MSC", "1.32", 1)
+                    Dim Form As frmReflectometer = FindDevice()
+                    Form.cmdWriteUpdate.PerformClick()
+                    Assert.Equal("Update complete!", Form.lblInfo.Text)
+                    Assert.Equal("qrelax_ms.prg", Form.lblFile.Text)
+                    Form.Close()
+                End Using
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub CancelledFileDialogKeepsTheNewDevice()
+        Run(Sub()
+                UseBinFiles("QFX")
+                Using PlugIn("QFX", "2.23", 2)
+                    Dim Form As frmReflectometer = FindDevice()
+                    WhenWindowOpens(Sub(Dialog) Dialog.CancelButton.PerformClick())
+                    Form.cmdOpenUpdate.PerformClick()
+                    Assert.True(Form._ConnectedDevice.IsNewDevice)
+                    Form.Close()
+                End Using
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub FilesHeldOpenByAWriterAreRead()
+        Run(Sub()
+                UseBinFiles("MN")
+                File.WriteAllText(Exclusions, "Infrared" & vbCrLf)
+                Dim Update As String = MakeUpdateFile("relax_held.prg", &H20000)
+                Try
+                    Using Device = PlugIn("MN", "2.20", 1), ExclusionsWriter As New FileStream(Exclusions, FileMode.Open, FileAccess.Write, FileShare.Read), _
+                          UpdateWriter As New FileStream(Update, FileMode.Open, FileAccess.Write, FileShare.Read)
+                        Dim Form As frmReflectometer = FindDevice()
+                        Assert.Equal("Infrared" & vbCrLf, File.ReadAllText(Exclusions))
+                        ChooseInFileDialog(Update)
+                        Form.cmdOpenUpdate.PerformClick()
+                        Form.cmdWriteUpdate.PerformClick()
+                        Assert.Equal("Update complete!", Form.lblInfo.Text)
+                        Assert.Equal(File.ReadAllBytes(Update), File.ReadAllBytes(FlashFile))
+                        Form.Close()
+                    End Using
+                Finally
+                    File.Delete(Exclusions)
+                End Try
             End Sub)
     End Sub
 

@@ -89,7 +89,7 @@ Namespace Shell32
         ''' it, so a failing HRESULT there becomes an exception.
         ''' </summary>
         <PreserveSig()>
-        Function GetTypeInfoCount() As Integer
+        Function GetTypeInfoCount(<Out> ByRef pctinfo As Integer) As Integer
 
         ''' <summary>
         ''' U4 marshals these Integers as unsigned 32-bit values on the native side.

@@ -33,6 +33,10 @@ End Class
 
 Public Class ManagementObjectCollection
     Inherits Collection(Of ManagementObject)
+    Implements IDisposable
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+    End Sub
 End Class
 
 Public Class ManagementObject
