@@ -68,15 +68,17 @@ Public Class SearchTests
     <Fact>
     Public Sub WithoutFriendlyNamesTheOsPortNamesAreSearched()
         Run(Sub()
-                UseBinFiles("MN")
-                Using PlugIn("MN", "2.20", 1)
-                    Dim Form As frmReflectometer = StartForm()
-                    Form._COM.Set_Exclusions = Nothing
-                    Form.cmdSuchen.PerformClick()
-                    Assert.Equal("Reflectometer found on /dev/ttyUSB0, Software Version = 2.20 !", Form.lblInfo.Text)
-                    Assert.Contains(" - connected to /dev/ttyUSB0 from SerialPort.GetPortNames", Form._Report.ToString)
-                    Form.Close()
-                End Using
+                For Each Case_ As String() In {New String() {"MN", "2.20", "1"}, New String() {"QFX", "2.23", "2"}}
+                    UseBinFiles(Case_(0))
+                    Using PlugIn(Case_(0), Case_(1), CInt(Case_(2)))
+                        Dim Form As frmReflectometer = StartForm()
+                        Form._COM.Set_Exclusions = Nothing
+                        Form.cmdSuchen.PerformClick()
+                        Assert.Equal("Reflectometer found on /dev/ttyUSB0, Software Version = " & Case_(1) & " !", Form.lblInfo.Text)
+                        Assert.Contains(" - connected to /dev/ttyUSB0 from SerialPort.GetPortNames", Form._Report.ToString)
+                        Form.Close()
+                    End Using
+                Next
             End Sub)
     End Sub
 

@@ -56,19 +56,22 @@ Public Class UpdateTests
     <Fact>
     Public Sub UpdateFileOfTheWrongLengthIsRefused()
         Run(Sub()
-                UseBinFiles("QFX")
-                Dim Update As String = MakeUpdateFile("qrelax_short2.prg", &H20000)
-                Using PlugIn("QFX", "2.23", 2)
-                    Dim Form As frmReflectometer = FindDevice()
-                    ChooseInFileDialog(Update)
-                    Form.cmdOpenUpdate.PerformClick()
-                    Assert.Equal(Update, Form.lblFile.Text)
-                    Form.cmdWriteUpdate.PerformClick()
-                    Assert.Equal("Error in CheckUpdateBytes, file length incorrect!", Form.lblInfo.Text)
-                    Assert.DoesNotContain(" - read file was successful", Form._Report.ToString)
-                    Assert.False(File.Exists(FlashFile))
-                    Form.Close()
-                End Using
+                For Each Generation As Integer In {2, 1}
+                    Dim Code As String = If(Generation = 2, "QFX", "MN")
+                    UseBinFiles(Code)
+                    Dim Update As String = MakeUpdateFile(If(Generation = 2, "qrelax_short2.prg", "relax_long.prg"), If(Generation = 2, &H20000, &H40000))
+                    Using PlugIn(Code, "2.23", Generation)
+                        Dim Form As frmReflectometer = FindDevice()
+                        ChooseInFileDialog(Update)
+                        Form.cmdOpenUpdate.PerformClick()
+                        Assert.Equal(Update, Form.lblFile.Text)
+                        Form.cmdWriteUpdate.PerformClick()
+                        Assert.Equal("Error in CheckUpdateBytes, file length incorrect!", Form.lblInfo.Text)
+                        Assert.DoesNotContain(" - read file was successful", Form._Report.ToString)
+                        Assert.False(File.Exists(FlashFile))
+                        Form.Close()
+                    End Using
+                Next
             End Sub)
     End Sub
 
