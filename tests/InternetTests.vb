@@ -1,8 +1,4 @@
 Imports System.IO
-Imports System.Net
-Imports System.Net.Sockets
-Imports System.Text
-Imports System.Threading
 
 Public Class InternetTests
     Inherits ProgramTest
@@ -12,8 +8,8 @@ Public Class InternetTests
     ''' <summary>
     ''' Starts the download server's stand-in and makes it the proxy, as start.sh does.
     ''' </summary>
-    Private Shared Function ServeDownloads(Optional ByVal Root As String = Nothing) As DownloadServer.FileServer
-        Dim Server As New DownloadServer.FileServer(If(Root, Downloads), 0)
+    Private Shared Function ServeDownloads(Optional ByVal Root As String = Nothing, Optional ByVal SendLength As Boolean = True) As DownloadServer.FileServer
+        Dim Server As New DownloadServer.FileServer(If(Root, Downloads), 0) With {.SendLength = SendLength}
         Server.Start()
         Environment.SetEnvironmentVariable("http_proxy", "http://127.0.0.1:" & Server.Port)
         Return Server
@@ -51,49 +47,15 @@ Public Class InternetTests
             End Sub)
     End Sub
 
-    ''' <summary>
-    ''' Serves the downloads as an HTTP/1.0 server may: with no Content-Length, the body ending where
-    ''' the connection closes.
-    ''' </summary>
-    Private Shared Function ServeDownloadsWithoutLength() As TcpListener
-        Dim Listener As New TcpListener(IPAddress.Loopback, 0)
-        Listener.Start()
-        Dim Worker As New Thread(Sub()
-                                     Try
-                                         Do
-                                             Using Client As TcpClient = Listener.AcceptTcpClient(), Stream As NetworkStream = Client.GetStream()
-                                                 Dim Reader As New StreamReader(Stream, Encoding.ASCII)
-                                                 Dim Url As String = Reader.ReadLine().Split(" "c)(1)
-                                                 Do While Reader.ReadLine() <> String.Empty
-                                                 Loop
-                                                 Dim Body As Byte() = File.ReadAllBytes(Path.Combine(Downloads, New Uri(Url).AbsolutePath.TrimStart("/"c)))
-                                                 Dim Head As Byte() = Encoding.ASCII.GetBytes("HTTP/1.0 200 OK" & vbCrLf & vbCrLf)
-                                                 Stream.Write(Head, 0, Head.Length)
-                                                 Stream.Write(Body, 0, Body.Length)
-                                             End Using
-                                         Loop
-                                     Catch ex As SocketException
-                                     End Try
-                                 End Sub) With {.IsBackground = True}
-        Worker.Start()
-        Environment.SetEnvironmentVariable("http_proxy", "http://127.0.0.1:" & CType(Listener.LocalEndpoint, IPEndPoint).Port)
-        Return Listener
-    End Function
-
     <Fact>
     Public Sub DownloadWithoutContentLengthIsUsed()
         Run(Sub()
                 UseBinFiles("QFX")
-                Dim Server As TcpListener = ServeDownloadsWithoutLength()
-                Try
-                    Using PlugIn("QFX", "2.23", 2)
-                        Dim Form As frmReflectometer = FindDevice()
-                        Assert.Equal("Source : Internet", Form.lblFile.Text)
-                        Form.Close()
-                    End Using
-                Finally
-                    Server.Stop()
-                End Try
+                Using Server = ServeDownloads(SendLength:=False), Device = PlugIn("QFX", "2.23", 2)
+                    Dim Form As frmReflectometer = FindDevice()
+                    Assert.Equal("Source : Internet", Form.lblFile.Text)
+                    Form.Close()
+                End Using
             End Sub)
     End Sub
 

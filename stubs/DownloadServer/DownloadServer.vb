@@ -1,7 +1,8 @@
 ' Stand-in for the firmware download server: a small HTTP file server on 127.0.0.1 that serves a
 ' folder laid out as the program's URLs (../downloads). The program reaches it as its proxy
 ' (http_proxy=http://127.0.0.1:<port>), so a request names the whole URL, of which the path
-' picks the file; a missing file is answered 404.
+' picks the file; a missing file is answered 404. With SendLength off it sends no Content-Length, as
+' some servers do: the body then ends where the connection closes.
 Imports System.IO
 Imports System.Net
 Imports System.Net.Sockets
@@ -32,6 +33,7 @@ Public Class FileServer
     Private ReadOnly Root As String
     Private ReadOnly Listener As TcpListener
     Private Worker As Thread
+    Public SendLength As Boolean = True
 
     Public Sub New(ByVal Folder As String, ByVal PortNumber As Integer)
         Root = Path.GetFullPath(Folder)
@@ -82,7 +84,7 @@ Public Class FileServer
         End If
         Dim Head As Byte() = Encoding.ASCII.GetBytes("HTTP/1.1 " & Status & vbCrLf &
                                                    "Content-Type: application/octet-stream" & vbCrLf &
-                                                   "Content-Length: " & Body.Length & vbCrLf &
+                                                   If(SendLength, "Content-Length: " & Body.Length & vbCrLf, "") &
                                                    "Connection: close" & vbCrLf & vbCrLf)
         Stream.Write(Head, 0, Head.Length)
         Stream.Write(Body, 0, Body.Length)
