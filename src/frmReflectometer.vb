@@ -190,12 +190,9 @@ Public Class frmReflectometer
             End If
             _DownloadPathes = Nothing
             UpdateFileName = Nothing
-            UpdateFileName = Nothing
             ExclusionsPath = String.Empty
             ExclusionsPath = Nothing
             Abbrechen = False
-            _DownloadPathes = Nothing
-            Exclusions = Nothing
             Exclusions = Nothing
             CI = Nothing
             ClassName = String.Empty
@@ -295,7 +292,7 @@ Public Class frmReflectometer
         End Using
     End Sub
 
-    Private Sub frmRelax_Load(sender As Object, e As System.EventArgs) Handles Me.Load
+    Private Sub frmReflectometer_Load(sender As Object, e As System.EventArgs) Handles Me.Load
         Try
             SetDownLoadPathes()
             lblCOM.Text = String.Empty
@@ -327,7 +324,7 @@ Public Class frmReflectometer
             SetSize()
             SetLogo()
             _Report.Append(" - start Sub Update_Load" & vbCrLf)
-            _SetText()
+            SetText()
             _Report.Append(" - looking for file " & ExclusionsPath & vbCrLf)
             If Not File.Exists(ExclusionsPath) Then
                 _Report.Append(" - file " & ExclusionsPath & " not found" & vbCrLf)
@@ -356,7 +353,6 @@ Public Class frmReflectometer
         Try
             Dim tmpStatus As Integer = MyInternet.Get_Internet_Status
             If tmpStatus <> InternetStatus.NO_CONNECTION And (Not tmpStatus = InternetStatus.INTERNET_CONNECTION_OFFLINE) And (Not tmpStatus = InternetStatus.INTERNET_CONNECTION_MODEM_BUSY) Then
-                Dim tmpBol As Boolean = True
                 _Report.Append(" - internet connection ok" & vbCrLf)
                 _Report.Append(" - connection type = " & MyInternet.Get_Internet_Status & vbCrLf)
                 _Versions = MyInternet.GetHTMLText(_VersionPath, "text/plain", 10, True)
@@ -403,8 +399,6 @@ Public Class frmReflectometer
                 cmdWriteUpdate.Visible = True
                 lblFile.Text = "Source : Local file or compiled resource"
             End If
-            Dim tmpBol1 As Boolean = False
-            Dim tmpBol2 As Boolean = False
             Return True
         Catch ex As Exception
             WriteError("Function GetUpdateFile", ex)
@@ -449,84 +443,84 @@ Public Class frmReflectometer
                 .Index = 0
                 .CompanyName = "SYVOLOR_ZENTEDOR"
                 .DeviceName = "RALMELIO® Relax"
-                .DeviceType = 0
+                .DeviceType = DeviceType.MN_URelax
                 .ReturnCode = "MN"
             End With
             With _DeviceInfos(1)
                 .Index = 1
                 .CompanyName = "SYVOLOR_ZENTEDOR"
                 .DeviceName = "QUANTOFIX® Relax"
-                .DeviceType = 2
+                .DeviceType = DeviceType.MN_QRelax
                 .ReturnCode = "QFX"
             End With
             With _DeviceInfos(2)
                 .Index = 2
                 .CompanyName = "Northwind Optics Ltd."
                 .DeviceName = "Reflection photometer"
-                .DeviceType = 4
+                .DeviceType = DeviceType.MS_QRelax
                 .ReturnCode = "MSC"
             End With
             With _DeviceInfos(3)
                 .Index = 3
                 .CompanyName = "Contoso Devices Co."
                 .DeviceName = "QUANTOFIX® Relax"
-                .DeviceType = 6
+                .DeviceType = DeviceType.PHX_QRelax
                 .ReturnCode = "PHX"
             End With
             With _DeviceInfos(4)
                 .Index = 4
                 .CompanyName = "Fabrikam Supplies Ltd."
                 .DeviceName = "E-Z Check® Reader"
-                .DeviceType = 8
+                .DeviceType = DeviceType.RPC_QRelax
                 .ReturnCode = "RPC"
             End With
             With _DeviceInfos(5)
                 .Index = 5
                 .CompanyName = "Selmetor Biomedical Pvt. Ltd."
                 .DeviceName = "Xpress mini UA"
-                .DeviceType = 10
+                .DeviceType = DeviceType.Selmetor_URelax
                 .ReturnCode = "ACX"
             End With
             With _DeviceInfos(6)
                 .Index = 6
                 .CompanyName = "Tailspin Medical GmbH"
                 .DeviceName = "reader Easy"
-                .DeviceType = 12
+                .DeviceType = DeviceType.RALNEDOR_Europe_URelax
                 .ReturnCode = "CPE"
             End With
             With _DeviceInfos(7)
                 .Index = 7
                 .CompanyName = "Tailspin Medical GmbH"
                 .DeviceName = "RALMELIO"
-                .DeviceType = 14
+                .DeviceType = DeviceType.RALNEDOR_Kuba_URelax
                 .ReturnCode = "RALNEDOR"
             End With
             With _DeviceInfos(8)
                 .Index = 8
                 .CompanyName = "Henry Cyterio Inc."
                 .DeviceName = "Urispec® Plus"
-                .DeviceType = 16
+                .DeviceType = DeviceType.Henry_Cyterio_URelax
                 .ReturnCode = "HSI"
             End With
             With _DeviceInfos(9)
                 .Index = 9
                 .CompanyName = "PELLETRO Pharmacal Corporation"
                 .DeviceName = "URS Reader"
-                .DeviceType = 18
+                .DeviceType = DeviceType.Pelletro_URelax
                 .ReturnCode = "JAS"
             End With
             With _DeviceInfos(10)
                 .Index = 10
                 .CompanyName = "Calnedor Scientific"
                 .DeviceName = "URI-DIEZ-READER"
-                .DeviceType = 20
+                .DeviceType = DeviceType.Calnedor_URelax
                 .ReturnCode = "LAP"
             End With
             With _DeviceInfos(11)
                 .Index = 11
                 .CompanyName = "Talsadex AB"
                 .DeviceName = "RALMELIO® Relax"
-                .DeviceType = 22
+                .DeviceType = DeviceType.Talsadex_URelax
                 .ReturnCode = "M24"
 
             End With
@@ -534,14 +528,14 @@ Public Class frmReflectometer
                 .Index = 12
                 .CompanyName = "Henry Cyterio Inc."
                 .DeviceName = "OneStepPlus"
-                .DeviceType = 24
+                .DeviceType = DeviceType.OSP_Europe_URelax
                 .ReturnCode = "OSP"
             End With
             With _DeviceInfos(13)
                 .Index = 13
                 .CompanyName = "welvavex"
                 .DeviceName = "Uranalyzer"
-                .DeviceType = 26
+                .DeviceType = DeviceType.NOV_QRelax
                 .ReturnCode = "URA"
             End With
 
@@ -590,7 +584,7 @@ Public Class frmReflectometer
         Return CompanyIndex.MN
     End Function
 
-    Private Sub _SetText()
+    Private Sub SetText()
         Try
             Dim tmpInt As Integer = GetCompanyIndex()
             With _DeviceInfos(tmpInt)
@@ -930,15 +924,15 @@ Public Class frmReflectometer
     End Function
 
     Private Sub LoadFile()
-        Dim tmp2 As Integer = 0
+        Dim Index As Integer = 0
         Try
             _Report.Append(vbCrLf & " - start Sub LoadFile" & vbCrLf)
-            If _ConnectedDevice.IsNewDevice Then tmp2 = 1
-            Dim Info As New FileInfo(UpdateFileName(tmp2))
+            If _ConnectedDevice.IsNewDevice Then Index = 1
+            Dim Info As New FileInfo(UpdateFileName(Index))
             lblFile.Text = Info.Name
             lblFile.Refresh()
-            Dim Datei As Byte() = _Writer.ReadBinaryFile(UpdateFileName(tmp2))
-            _Report.Append(" - read file " & UpdateFileName(tmp2) & vbCrLf)
+            Dim Datei As Byte() = _Writer.ReadBinaryFile(UpdateFileName(Index))
+            _Report.Append(" - read file " & UpdateFileName(Index) & vbCrLf)
             _COM.SetRelaxToUpdateMode(_ConnectedDevice.DeviceVersion)
             If _ConnectedDevice.IsNewDevice Then
                 If Updater2 IsNot Nothing Then Updater2.Dispose()
@@ -955,8 +949,8 @@ Public Class frmReflectometer
             _Report.Append(" - read file was successful" & vbCrLf)
             _Report.Append(vbCrLf)
         Catch ex As Exception
-            WriteError("Sub LoadFile, FileName = " & UpdateFileName(tmp2), ex)
-            _Report.Append(" - LoadFile, FileName = " & UpdateFileName(tmp2) & " failed" & vbCrLf)
+            WriteError("Sub LoadFile, FileName = " & UpdateFileName(Index), ex)
+            _Report.Append(" - LoadFile, FileName = " & UpdateFileName(Index) & " failed" & vbCrLf)
         End Try
     End Sub
 
