@@ -31,10 +31,8 @@ Friend Class clsInternet
 
 	Friend ReadOnly Property Get_Internet_Status As Integer
 		Get
-			Dim Help As Integer
 			MyParent._Report.Append(vbNewLine & " - get internet status results in : ")
-			Help = InternetStatus
-			Select Case Help
+			Select Case InternetStatus
 				Case frmReflectometer.InternetStatus.INTERNET_CONNECTION_MODEM
 					MyParent._Report.Append("by modem")
 				Case frmReflectometer.InternetStatus.INTERNET_CONNECTION_LAN
@@ -49,7 +47,7 @@ Friend Class clsInternet
 					MyParent._Report.Append("is configured")
 				Case frmReflectometer.InternetStatus.INTERNET_RAS_INSTALLED
 					MyParent._Report.Append("through ras")
-				Case -99
+				Case frmReflectometer.InternetStatus.NO_CONNECTION
 					MyParent._Report.Append("not network detected")
 			End Select
 			MyParent._Report.Append(vbNewLine)
@@ -109,7 +107,7 @@ Friend Class clsInternet
 	Friend Sub New()
 		disposed = False
 		MyParent = Nothing
-		InternetStatus = -99
+		InternetStatus = frmReflectometer.InternetStatus.NO_CONNECTION
 		wRequest = Nothing
 		wResponse = Nothing
 		Message = New StringBuilder(50000)
@@ -117,7 +115,6 @@ Friend Class clsInternet
 		StopUhr = Nothing
 		MNMessage = Nothing
 		ClassName = Me.GetType().Name
-		disposed = False
 		MNMessage = New frmMNMessage
 		MNMessage.Set_My_Parent = MyParent
 		CheckConnection()
@@ -150,7 +147,7 @@ Friend Class clsInternet
 				Message.Clear()
 				Message = Nothing
 			End If
-			InternetStatus = -99
+			InternetStatus = frmReflectometer.InternetStatus.NO_CONNECTION
 			InternetStatus = Nothing
 			MyParent = Nothing
 		Catch ex As Exception
@@ -172,21 +169,21 @@ Friend Class clsInternet
 #Region "Checks"
 
 	Private Sub CheckConnection()
-		InternetStatus = -99
+		InternetStatus = frmReflectometer.InternetStatus.NO_CONNECTION
 		Try
 			If NativeMethods.InternetGetConnectedState(InternetStatus, 0) Then
 				If Is_Internet_Configured() Then
 					If Is_Internet_Offline() Then
-						InternetStatus = -99
+						InternetStatus = frmReflectometer.InternetStatus.NO_CONNECTION
 					End If
 					If Is_Internet_Modem_Busy() Then
-						InternetStatus = -99
+						InternetStatus = frmReflectometer.InternetStatus.NO_CONNECTION
 					End If
 				Else
-					InternetStatus = -99
+					InternetStatus = frmReflectometer.InternetStatus.NO_CONNECTION
 				End If
 			Else
-				InternetStatus = -99
+				InternetStatus = frmReflectometer.InternetStatus.NO_CONNECTION
 			End If
 		Catch ex As Exception
 			WriteError("Function Is_Internet_Connected", ex)
@@ -199,7 +196,6 @@ Friend Class clsInternet
 
 	Friend Function GetHTMLText(Pfad As String, Mime As String, WaitTime As Integer, Delete As Boolean) As String
 		Dim GesamtText As String = String.Empty
-		Dim TempString As String
 		Dim sr As IO.StreamReader = Nothing
 		Dim Policy As Cache.RequestCachePolicy = Nothing
 		Dim cValue As Char() = New Char(256) {}
@@ -241,8 +237,7 @@ Friend Class clsInternet
 			MyParent.ProgressBar1.Value = 80
 			GesamtText = String.Empty
 			While iBytes > 0
-				TempString = New String(cValue, 0, iBytes)
-				GesamtText &= TempString
+				GesamtText &= New String(cValue, 0, iBytes)
 				iBytes = sr.Read(cValue, 0, 256)
 			End While
 			MyParent.ProgressBar1.Value = 90
@@ -274,7 +269,6 @@ Friend Class clsInternet
 				sr = Nothing
 			End If
 			Policy = Nothing
-			cValue = Nothing
 			cValue = Nothing
 			MyParent.ProgressBar1.Visible = False
 			Application.UseWaitCursor = False
@@ -371,7 +365,6 @@ Friend Class clsInternet
 			MyParent._Report.Append(" - download of " & WebPath(Counter) & " not possible" & vbNewLine)
 			MyParent.lblInfo.Text = WebPath(Counter) & " not found!"
 		Finally
-			buffer = Nothing
 			buffer = Nothing
 			If MyParent._WartenFenster IsNot Nothing Then
 				If Not MyParent._WartenFenster.IsDisposed Then
