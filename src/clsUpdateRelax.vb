@@ -65,10 +65,6 @@ Imports System.GC
             secTbl = Nothing
             ClassName = String.Empty
             ClassName = Nothing
-            SendData = Nothing
-            RecData = Nothing
-            XXB = Nothing
-            secTbl = Nothing
             RecLen = 0
             RecSt = 0
             DevSt = 0
@@ -304,28 +300,28 @@ Imports System.GC
                 .Visible = True
             End With
 
-            ' Blocks are written from the highest address down to &HFE0000. namm And &H1FFFF gives
+            ' Blocks are written from the highest address down to &HFE0000. adr And &H1FFFF gives
             ' the image offset, for example &HFFFFC0 gives &H1FFC0.
-            For namm As Integer = address2 To address1 Step -&H40
+            For adr As Integer = address2 To address1 Step -&H40
                 MyParent.Break = False
-                MyParent.lblInfo.Text = "Address = " & namm.ToString("X", CI)
+                MyParent.lblInfo.Text = "Address = " & adr.ToString("X", CI)
                 MyParent.lblInfo.Refresh()
                 ' A block that is all &HFF is not sent, which leaves the erased content. The first
                 ' byte that is not &HFF sends the whole block and ends the scan.
                 For j As Integer = 0 To 63
-                    If UpdateBytes((namm And &H1FFFF) + j) <> &HFF Then
-                        command(0) = CByte(namm And &HFF)
-                        command(1) = CByte((namm >> 8) And &HFF)
-                        command(2) = CByte((namm >> 16) And &HFF)
+                    If UpdateBytes((adr And &H1FFFF) + j) <> &HFF Then
+                        command(0) = CByte(adr And &HFF)
+                        command(1) = CByte((adr >> 8) And &HFF)
+                        command(2) = CByte((adr >> 16) And &HFF)
                         ' The payload is 3 address bytes, low byte first, then the length &H40 and
                         ' 64 data bytes. That is 68 = &H44, the len given to SendRec.
                         command(3) = &H40
                         For m As Integer = 0 To 63
-                            command(4 + m) = UpdateBytes(((namm And &H1FFFF) + m))
+                            command(4 + m) = UpdateBytes(((adr And &H1FFFF) + m))
                         Next
                         SendDataLoad(command, 68)
                         If Not SendRec("W"c, &H44) Then
-                            MyParent.lblInfo.Text = "Write Error at addr2 = " & namm.ToString("X", CI) & ", i = " & j.ToString(CI)
+                            MyParent.lblInfo.Text = "Write Error at addr2 = " & adr.ToString("X", CI) & ", i = " & j.ToString(CI)
                             Return (False)
                         End If
                         Exit For

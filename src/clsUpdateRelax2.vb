@@ -41,11 +41,6 @@ Imports System.Threading
          secTbl = Nothing
          ClassName = String.Empty
          ClassName = Nothing
-
-         SendData = Nothing
-         RecData = Nothing
-         XXB = Nothing
-         secTbl = Nothing
          RecLen = 0
          RecSt = 0
          DevSt = 0
@@ -168,11 +163,11 @@ Imports System.Threading
    ''' or p.Length. Exceptions are logged and not passed to the caller.
    ''' </summary>
    Private Sub SendDataLoad(ByRef p As Byte(), ByVal num As Integer)
-      Dim ip0 As Integer = 0
+      Dim i As Integer = 0
       Try
          Do
-            SendData(ip0) = p(ip0)
-            ip0 += 1
+            SendData(i) = p(i)
+            i += 1
             num -= 1
          Loop While num <> 0
       Catch ex As Exception
@@ -235,12 +230,11 @@ Imports System.Threading
             SendDataLoad(data, 3)
             MyParent.ProgressBar1.Value = i
             MyParent.ProgressBar1.Refresh()
-            If Not SendRec("C", CByte(3)) Then
+            If Not SendRec("C", 3) Then
                Return False
             End If
-            ' Pauses with _COM.Wait(&HFA0), that is 4000, after each erase before the next
-            ' command.
-            MyParent._COM.Wait(&HFA0I)
+            ' Pauses 4000 ms after each erase before the next command.
+            MyParent._COM.Wait(4000)
          Next
          MyParent.lblInfo.Text = "Ready"
          MyParent.ProgressBar1.Visible = False
@@ -263,10 +257,10 @@ Imports System.Threading
          MyParent.Break = False
          MyParent._Report.Append(" - start WriteUpdateBytes" & vbCrLf)
          Dim DataArr As Byte() = New Byte(67) {}
-         Dim a2 As Integer = &HFFFFC0
-         Dim a1 As Integer = &HFC0000
+         Dim address2 As Integer = &HFFFFC0
+         Dim address1 As Integer = &HFC0000
          ' (&HFFFFC0 - &HFC0000) / 64 = 4095, one less than the 4096 blocks the loop visits.
-         Dim MX As Integer = CInt((a2 - a1) / 64)
+         Dim MX As Integer = CInt((address2 - address1) / 64)
          With MyParent.ProgressBar1
             .Minimum = 0
             .Maximum = MX
@@ -274,7 +268,7 @@ Imports System.Threading
             .Visible = True
          End With
          ' Runs from the highest block down to &HFC0000 in steps of 64, 4096 blocks in all.
-         For adr As Integer = a2 To a1 Step -64
+         For adr As Integer = address2 To address1 Step -64
             Dim i As Integer
             MyParent.Break = False
             MyParent.lblInfo.Text = String.Concat("Address = ", adr.ToString("X", CI))
@@ -292,16 +286,14 @@ Imports System.Threading
                   DataArr(0) = CByte(adr And &HFF)
                   DataArr(1) = CByte(adr >> 8 And &HFF)
                   DataArr(2) = CByte(adr >> 16 And &HFF)
-                  DataArr(3) = CByte(64)
+                  DataArr(3) = 64
                   Dim j As Integer = 0
                   Do
-                     ipd = adr And &H1FFFF
-                     ipd += j
-                     DataArr(4 + j) = CByte(UpdateBytes((adr And &H3FFFF) + j))
+                     DataArr(4 + j) = UpdateBytes((adr And &H3FFFF) + j)
                      j += 1
                   Loop While j <= 63
                   SendDataLoad(DataArr, 68)
-                  If Not SendRec("W", CByte(68)) Then
+                  If Not SendRec("W", 68) Then
                      MyParent.lblInfo.Text = String.Concat("Write Error at addr2 = ", adr.ToString("X", CI), ", i = ", i.ToString(CI))
                      Return False
                   End If
@@ -315,7 +307,7 @@ Imports System.Threading
                MyParent.ProgressBar1.Refresh()
             End If
             ' Waits after every block, also after blank ones that sent nothing.
-            MyParent._COM.Wait(&H2I)
+            MyParent._COM.Wait(2)
          Next
          MyParent.lblInfo.Text = "Ready"
          MyParent.ProgressBar1.Visible = False
@@ -339,7 +331,7 @@ Imports System.Threading
          Data(1) = &H0
          Data(2) = &HFC
          SendDataLoad(Data, 3)
-         Return SendRec("G", CByte(3))
+         Return SendRec("G", 3)
       Catch ex As Exception
          WriteError("Function GoRelax", ex)
          MyParent.lblInfo.Text = " | Go Relax Error | "
@@ -351,8 +343,7 @@ Imports System.Threading
    ''' makes Substring throw, and this overload does not catch it.
    ''' </summary>
    Private Function SendRec(ByVal cmd As String, ByVal len As Byte) As Boolean
-      Dim byte_cmd As Byte = CByte(Asc(cmd.Substring(0, 1)))
-      Return SendRec(byte_cmd, len)
+      Return SendRec(CByte(Asc(cmd.Substring(0, 1))), len)
    End Function
 
    Private RecData As Byte()
@@ -390,7 +381,7 @@ Imports System.Threading
 
          ' Commands above &H7F get no reply and count as sent; "C", "W" and "G" are all below, so
          ' each waits for one.
-         If CInt(cmd) > &H7FI Then Return True
+         If cmd > &H7F Then Return True
 
          ' Bytes before &HAE are discarded. The search has no count limit; it ends only on &HAE or
          ' a read timeout.
@@ -428,7 +419,7 @@ Imports System.Threading
       Try
          If (X And ProtMask) = Prot_Ch Then
             If Not SendByte(DataP_Ch) Then Return False
-            X = CByte(X And &H7FI)
+            X = CByte(X And &H7F)
          End If
          If Not SendByte(X) Then Return False
          Return True
@@ -469,7 +460,7 @@ Imports System.Threading
    Private Function RecPByte(ByRef X As Byte) As Boolean
       Try
          If Not RecByte(X) Then Return False
-         If (X And &HFCI) = &HACI Then
+         If (X And ProtMask) = Prot_Ch Then
             If Not RecByte(X) Then Return False
             X = CByte(X Or &H80)
          End If
@@ -489,13 +480,11 @@ Imports System.Threading
    ''' ends early with False.
    ''' </summary>
    Private Function RecByte(ByRef var As Byte) As Boolean
-      Dim time As Int32
-      time = 200
+      Dim time As Integer = 200
       MyParent.Break = False
       Try
          Do
-            Dim cnt As Int32
-            cnt = MyParent._COM.Com1.BytesToRead
+            Dim cnt As Integer = MyParent._COM.Com1.BytesToRead
             If cnt > 0 Then
                var = CByte(MyParent._COM.Com1.ReadByte)
                MyParent.Break = True
@@ -516,27 +505,27 @@ Imports System.Threading
    ''' low gives bits 0 to 7 and high bits 8 to 15: for &amp;H1234, &amp;H34 and &amp;H12.
    ''' </summary>
    Private Shared Function low(ByVal X As Short) As Byte
-      Return CByte(X And &HFFI)
+      Return CByte(X And &HFF)
    End Function
    Private Shared Function low(ByVal X As Integer) As Byte
-      Return CByte(X And &HFFI)
+      Return CByte(X And &HFF)
    End Function
    Private Shared Function high(ByVal X As Short) As Byte
-      Return CByte((X >> 8) And &HFFI)
+      Return CByte((X >> 8) And &HFF)
    End Function
    Private Shared Function high(ByVal X As Integer) As Byte
-      Return CByte((X >> 8) And &HFFI)
+      Return CByte((X >> 8) And &HFF)
    End Function
    ''' <summary>
    ''' Sync1_Ch and Prot_Ch share &amp;HAC; ProtMask &amp;HFC matches all four framing values
    ''' &amp;HAC to &amp;HAF, which is why SendPByte escapes that range.
    ''' </summary>
-   Private Const Sync1_Ch As Byte = &HACI
-   Private Const Sync2_Ch As Byte = &HADI
-   Private Const Sync3_Ch As Byte = &HAEI
-   Private Const ProtMask As Byte = &HFCI
-   Private Const Prot_Ch As Byte = &HACI
-   Private Const DataP_Ch As Byte = &HAFI
+   Private Const Sync1_Ch As Byte = &HAC
+   Private Const Sync2_Ch As Byte = &HAD
+   Private Const Sync3_Ch As Byte = &HAE
+   Private Const ProtMask As Byte = &HFC
+   Private Const Prot_Ch As Byte = &HAC
+   Private Const DataP_Ch As Byte = &HAF
    ''' <summary>
    ''' These equal the codes SendRec(String) derives from "C", "W" and "G".
    ''' </summary>
