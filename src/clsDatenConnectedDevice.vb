@@ -131,7 +131,6 @@ Friend Class clsDatenConnectedDevice
         xDeviceVersion = -99
         xIsNeutralVersion = False
         xIsNewDevice = False
-        disposed = False
     End Sub
 
 #End Region

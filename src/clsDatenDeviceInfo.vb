@@ -234,9 +234,6 @@
         xCompanyName = String.Empty
         xDeviceName = String.Empty
         xReturnCode = String.Empty
-
-
-        disposed = False
     End Sub
 
 

@@ -67,7 +67,6 @@ Friend Class clsDatenSoftwareVersions
         ClassName = "clsDatenSoftwareVersions"
         disposed = False
         RelaxVersions = Nothing
-        disposed = False
 
         ReDim RelaxVersions(27)
         RelaxVersions(0) = "2.23"
@@ -109,7 +108,6 @@ Friend Class clsDatenSoftwareVersions
         ClassName = String.Empty
         ClassName = Nothing
 
-        RelaxVersions = Nothing
         RelaxVersions = Nothing
     End Sub
 

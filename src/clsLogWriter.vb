@@ -1,4 +1,3 @@
-Imports System.Drawing.Printing
 <Serializable()>
 Friend Class clsLogWriter
     Implements IMN_Class
@@ -74,7 +73,6 @@ Friend Class clsLogWriter
         MyParent = Nothing
         Logbuch = Nothing
         ClassName = "clsLogWriter"
-        disposed = False
     End Sub
 
 #End Region

@@ -149,19 +149,9 @@ Imports System.Windows.Forms
 
     Friend Sub New()
         Try
-            MyParent = MyParent
-
             ' Both log folders sit next to the executable and are created if missing.
             ErrorLogPath = Application.StartupPath & "\errorlog"
             MessageLogPath = Application.StartupPath & "\updatelog"
-            Try
-                If Not Directory.Exists(ErrorLogPath) Then
-                    Directory.CreateDirectory(ErrorLogPath)
-                End If
-            Catch ex As Exception
-                NewReport.Append(" - error in clsMessageWriter, Sub New : " & vbCrLf)
-                NewReport.Append(ex.ToString & vbCrLf)
-            End Try
             Try
                 If Not Directory.Exists(ErrorLogPath) Then
                     Directory.CreateDirectory(ErrorLogPath)
