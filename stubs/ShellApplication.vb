@@ -16,13 +16,13 @@ Friend Class ShellApplication
         Return Nothing
     End Function
 
-    Public ReadOnly Property Dummi1 As Object Implements Shell32ZipOnly.IShellDispatch.Dummi1
+    Public ReadOnly Property Application As Object Implements Shell32ZipOnly.IShellDispatch.Application
         Get
             Throw New NotSupportedException()
         End Get
     End Property
 
-    Public ReadOnly Property Dummi2 As Object Implements Shell32ZipOnly.IShellDispatch.Dummi2
+    Public ReadOnly Property Parent As Object Implements Shell32ZipOnly.IShellDispatch.Parent
         Get
             Throw New NotSupportedException()
         End Get
