@@ -399,12 +399,6 @@ Imports System.Management
                 Beschäftigt = False
                 MyParent._Report.Append(" - GetFriendlyNames return nothing" & vbNewLine)
             Else
-                Dim PortListe As String = String.Empty
-                For i As Integer = 0 To cPorts2.Length - 2
-                    PortListe += cPorts2(i) & "; "
-                Next
-                PortListe += cPorts2(cPorts2.Length - 1)
-
                 MyParent.ProgressBar2.Minimum = 0
                 MyParent.ProgressBar2.Value = 0
                 MyParent.ProgressBar2.Maximum = cPorts2.GetUpperBound(0)
@@ -464,11 +458,7 @@ Imports System.Management
             Else
                 MyParent.ProgressBar2.Minimum = 0
                 MyParent.ProgressBar2.Value = 0
-                If cPorts3.Length = 0 Then
-                    MyParent.ProgressBar2.Maximum = 0
-                Else
-                    MyParent.ProgressBar2.Maximum = cPorts3.GetUpperBound(0)
-                End If
+                MyParent.ProgressBar2.Maximum = cPorts3.GetUpperBound(0)
 
                 Dim j As Integer = 0
                 For i As Integer = cPorts3.GetUpperBound(0) To 0 Step -1
@@ -555,12 +545,6 @@ Imports System.Management
                 Beschäftigt = False
                 MyParent._Report.Append(" - GetFriendlyNames return nothing" & vbNewLine)
             Else
-                Dim PortListe As String = String.Empty
-                For i As Integer = 0 To cPorts2.Length - 2
-                    PortListe += cPorts2(i) & "; "
-                Next
-                PortListe += cPorts2(cPorts2.Length - 1)
-
                 MyParent.ProgressBar2.Minimum = 0
                 MyParent.ProgressBar2.Value = 0
                 MyParent.ProgressBar2.Maximum = cPorts2.GetUpperBound(0)
