@@ -157,8 +157,7 @@ Friend Class clsInternet
 
 	Private Sub WriteError(Caller As String, e As Exception) Implements IMN_ALL.WriteError
 		Try
-			Dim Text As String
-			Text = "Class clsInternet, " & Caller & vbNewLine & e.ToString
+			Dim Text As String = "Class clsInternet, " & Caller & vbNewLine & e.ToString
 			MyParent.WriteErrorM(Text, e)
 		Catch
 		End Try

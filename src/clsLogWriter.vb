@@ -97,8 +97,7 @@ Friend Class clsLogWriter
 
     Private Sub WriteError(Caller As String, e As Exception) Implements IMN_ALL.WriteError
         Try
-            Dim Text As String
-            Text = "Class " & ClassName & ", " & Caller & vbNewLine & e.ToString
+            Dim Text As String = "Class " & ClassName & ", " & Caller & vbNewLine & e.ToString
             MyParent.WriteErrorM(Text, e)
         Catch
         End Try
